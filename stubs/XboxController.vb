@@ -3,11 +3,9 @@
 ' of seven integers separated by spaces, in the order of XINPUT_GAMEPAD: buttons, left trigger,
 ' right trigger, left stick X, left stick Y, right stick X, right stick Y. Without the variable or
 ' the file, the controller reads at rest.
-Imports System.Drawing
 
 Namespace J2i.Net.XInputWrapper
     Public Class XboxController
-        Private buttons As Integer
         Private state(6) As Integer
 
         Public Shared Function RetrieveController(index As Integer) As XboxController
@@ -26,7 +24,6 @@ Namespace J2i.Net.XInputWrapper
             End If
 
             state = values
-            buttons = values(0)
         End Sub
 
         Public ReadOnly Property LeftTrigger As Integer
@@ -52,72 +49,72 @@ Namespace J2i.Net.XInputWrapper
 
         Public ReadOnly Property IsDPadUpPressed As Boolean
             Get
-                Return (buttons And &H1) <> 0
+                Return (state(0) And &H1) <> 0
             End Get
         End Property
         Public ReadOnly Property IsDPadDownPressed As Boolean
             Get
-                Return (buttons And &H2) <> 0
+                Return (state(0) And &H2) <> 0
             End Get
         End Property
         Public ReadOnly Property IsDPadLeftPressed As Boolean
             Get
-                Return (buttons And &H4) <> 0
+                Return (state(0) And &H4) <> 0
             End Get
         End Property
         Public ReadOnly Property IsDPadRightPressed As Boolean
             Get
-                Return (buttons And &H8) <> 0
+                Return (state(0) And &H8) <> 0
             End Get
         End Property
         Public ReadOnly Property IsStartPressed As Boolean
             Get
-                Return (buttons And &H10) <> 0
+                Return (state(0) And &H10) <> 0
             End Get
         End Property
         Public ReadOnly Property IsBackPressed As Boolean
             Get
-                Return (buttons And &H20) <> 0
+                Return (state(0) And &H20) <> 0
             End Get
         End Property
         Public ReadOnly Property IsLeftStickPressed As Boolean
             Get
-                Return (buttons And &H40) <> 0
+                Return (state(0) And &H40) <> 0
             End Get
         End Property
         Public ReadOnly Property IsRightStickPressed As Boolean
             Get
-                Return (buttons And &H80) <> 0
+                Return (state(0) And &H80) <> 0
             End Get
         End Property
         Public ReadOnly Property IsLeftShoulderPressed As Boolean
             Get
-                Return (buttons And &H100) <> 0
+                Return (state(0) And &H100) <> 0
             End Get
         End Property
         Public ReadOnly Property IsRightShoulderPressed As Boolean
             Get
-                Return (buttons And &H200) <> 0
+                Return (state(0) And &H200) <> 0
             End Get
         End Property
         Public ReadOnly Property IsAPressed As Boolean
             Get
-                Return (buttons And &H1000) <> 0
+                Return (state(0) And &H1000) <> 0
             End Get
         End Property
         Public ReadOnly Property IsBPressed As Boolean
             Get
-                Return (buttons And &H2000) <> 0
+                Return (state(0) And &H2000) <> 0
             End Get
         End Property
         Public ReadOnly Property IsXPressed As Boolean
             Get
-                Return (buttons And &H4000) <> 0
+                Return (state(0) And &H4000) <> 0
             End Get
         End Property
         Public ReadOnly Property IsYPressed As Boolean
             Get
-                Return (buttons And &H8000) <> 0
+                Return (state(0) And &H8000) <> 0
             End Get
         End Property
     End Class

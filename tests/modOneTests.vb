@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ' All tests stay in this one class, so xunit runs them one after another: the environment
 ' variables that the stand-ins read are shared by the whole process.
 Public Class modOneTests
