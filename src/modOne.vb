@@ -228,7 +228,8 @@ ErrGoTo:
         Dim classname As String
         Dim deviceId As String
 
-        For Each queryObj As ManagementObject In s.Get()
+        Dim results As ManagementObjectCollection = s.Get()
+        For Each queryObj As ManagementObject In results
 
             name = TryCast(queryObj("Name"), String)
             classname = TryCast(queryObj("ClassGuid"), String)
@@ -258,9 +259,10 @@ ErrGoTo:
                     End If
 
                     ' An all-zero address is skipped, so only ports that map to a remote device
-                    ' are listed.
-                    Dim tmp1 As Decimal = Convert.ToUInt64(mac, 16)
-                    If tmp1 > 0 Then
+                    ' are listed. A fifth part that is no hex address, as on a port that is not
+                    ' Bluetooth, is skipped too.
+                    Dim tmp1 As ULong
+                    If ULong.TryParse(mac, Globalization.NumberStyles.AllowHexSpecifier, Nothing, tmp1) AndAlso tmp1 > 0 Then
 
                         Dim macAsString As String = GetBluetoothRegistryName(mac)
                         ports.Add(comPort & " = " & macAsString.Trim())
@@ -268,6 +270,8 @@ ErrGoTo:
                 End If
             End If
         Next
+        results.Dispose()
+        s.Dispose()
 
         Return ports.ToArray()
     End Function

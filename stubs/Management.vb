@@ -5,24 +5,25 @@
 ' finds nothing.
 Namespace System.Management
     Public Class ManagementObjectSearcher
+        Implements IDisposable
         Private queryString As String
 
         Public Sub New(query As String)
             queryString = query
         End Sub
 
-        Public Function [Get]() As ManagementObject()
-            Dim retValue As New List(Of ManagementObject)
+        Public Function [Get]() As ManagementObjectCollection
+            Dim retValue As New ManagementObjectCollection
             Dim className As String = Text.RegularExpressions.Regex.Match(queryString, "\bFROM\s+(\w+)", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
             Dim folder As String = Environment.GetEnvironmentVariable("WMI_DATA")
 
             If String.IsNullOrEmpty(folder) OrElse className = "" Then
-                Return retValue.ToArray()
+                Return retValue
             End If
 
             Dim dataFile As String = IO.Path.Combine(folder, className & ".txt")
             If Not IO.File.Exists(dataFile) Then
-                Return retValue.ToArray()
+                Return retValue
             End If
 
             Dim lines() As String = IO.File.ReadAllLines(dataFile)
@@ -35,8 +36,20 @@ Namespace System.Management
                 Next
             End If
 
-            Return retValue.ToArray()
+            Return retValue
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+    ' What a query found. Nothing here holds a resource, so Dispose has nothing to release.
+    Public Class ManagementObjectCollection
+        Inherits List(Of ManagementObject)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject

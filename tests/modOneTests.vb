@@ -91,6 +91,7 @@ Public Class modOneTests
             "Serial over Bluetooth (COM6)" & vbTab & ports & vbTab & serial & "000000000000_00000000",
             "Headset" & vbTab & "{e0cbf06c-cd8b-4647-bb8a-263b43f0f974}" & vbTab & serial & "001122334455_C00000000",
             "Communications Port (COM1)" & vbTab & ports & vbTab & "ACPI\PNP0501\1",
+            "USB Serial Port (COM3)" & vbTab & ports & vbTab & "FTDIBUS\VID_0403&PID_6001&SER_A50285BI&MI_00&PORT_B\0000",
             "Serial over Bluetooth (COM7)" & vbTab & ports & vbTab & serial & "AABBCCDDEEFF_C00000000",
             "Serial over Bluetooth" & vbTab & ports & vbTab & serial & "001122334455_C00000001"})
 
