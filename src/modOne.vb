@@ -221,14 +221,14 @@ ErrGoTo:
     End Sub
     Public Function GetBluetoothPorts() As String()
         ' Get Bluetooth name
-        Dim reg As Text.RegularExpressions.Regex = New Regex("(COM\d+)")
+        Dim comPortRegex As Text.RegularExpressions.Regex = New Regex("(COM\d+)")
         Dim ports As List(Of String) = New List(Of String)
-        Dim s As ManagementObjectSearcher = New ManagementObjectSearcher("SELECT * FROM Win32_PnPEntity")
+        Dim searcher As ManagementObjectSearcher = New ManagementObjectSearcher("SELECT * FROM Win32_PnPEntity")
         Dim name As String
         Dim classname As String
         Dim deviceId As String
 
-        Dim results As ManagementObjectCollection = s.Get()
+        Dim results As ManagementObjectCollection = searcher.Get()
         For Each queryObj As ManagementObject In results
 
             name = TryCast(queryObj("Name"), String)
@@ -238,40 +238,40 @@ ErrGoTo:
             ' Keeps only entries in the Ports (COM & LPT) device class that have a DeviceID.
             If classname IsNot Nothing AndAlso deviceId IsNot Nothing AndAlso String.Equals(classname, "{4d36e978-e325-11ce-bfc1-08002be10318}", StringComparison.InvariantCulture) Then
                 Dim parts() As String = deviceId.Split("&"c)
-                Dim vidpid() As String
+                Dim addressParts() As String
                 Dim mac As String
-                Dim match1 As Match
+                Dim comPortMatch As Match
 
                 ' The fifth "&" part is expected to start with the remote address, which ends at
                 ' the first "_".
                 If parts.Length >= 5 Then
-                    vidpid = parts(4).Split("_"c)
-                    mac = vidpid(0)
+                    addressParts = parts(4).Split("_"c)
+                    mac = addressParts(0)
 
-                    match1 = reg.Match(name)
+                    comPortMatch = comPortRegex.Match(name)
 
                     ' This stays empty when the name holds no "COMn", and the entry is still
                     ' added.
                     Dim comPort As String = ""
 
-                    If match1.Success Then
-                        comPort = match1.Groups(1).ToString()
+                    If comPortMatch.Success Then
+                        comPort = comPortMatch.Groups(1).ToString()
                     End If
 
                     ' An all-zero address is skipped, so only ports that map to a remote device
                     ' are listed. A fifth part that is no hex address, as on a port that is not
                     ' Bluetooth, is skipped too.
-                    Dim tmp1 As ULong
-                    If ULong.TryParse(mac, Globalization.NumberStyles.AllowHexSpecifier, Nothing, tmp1) AndAlso tmp1 > 0 Then
+                    Dim macValue As ULong
+                    If ULong.TryParse(mac, Globalization.NumberStyles.AllowHexSpecifier, Nothing, macValue) AndAlso macValue > 0 Then
 
-                        Dim macAsString As String = GetBluetoothRegistryName(mac)
-                        ports.Add(comPort & " = " & macAsString.Trim())
+                        Dim deviceName As String = GetBluetoothRegistryName(mac)
+                        ports.Add(comPort & " = " & deviceName.Trim())
                     End If
                 End If
             End If
         Next
         results.Dispose()
-        s.Dispose()
+        searcher.Dispose()
 
         Return ports.ToArray()
     End Function
