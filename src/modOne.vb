@@ -287,9 +287,7 @@ ErrGoTo:
         Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(subkey)
 
             If key IsNot Nothing Then
-                Dim nameValue As Object = key.GetValue("Name")
-
-                Dim nameBytes As Byte() = TryCast(nameValue, Byte())
+                Dim nameBytes As Byte() = TryCast(key.GetValue("Name"), Byte())
 
                 If nameBytes IsNot Nothing Then
                     retVal = System.Text.Encoding.ASCII.GetString(nameBytes)
