@@ -209,7 +209,6 @@ Module modOne
                 Next
             End If
 
-ReTry1:
             Dim sw As IO.StreamWriter = IO.File.AppendText(logFile)
 
             sw.WriteLine(Now() & vbTab & IndStr & vbTab & Text)
